@@ -76,7 +76,7 @@ Module Procedure
             ComandoSql = ComandoSql & "GROUP BY SUBSTRING (t.data1,3,2) ORDER BY SUBSTRING (t.data1,3,2)"
         End If
 
-        ConnessDati = "Network Library=DBMSSOCN;Data Source=192.168.0.106,1433;User ID=sa;Initial Catalog=" & Database
+        ConnessDati = My.Settings.Server & ";Initial Catalog=" & Database
 
         ' Without both a platform and a year, nothing is queried and only a message box appears.
         If frmStatistiche.cmbPiatta.Text <> "" And frmStatistiche.cmbAnno.Text <> "" Then

@@ -4,7 +4,7 @@ Public Class frmStatistiche
 
     Private Sub frmStatistiche_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
-        Dim connectionString As String = "Network Library=DBMSSOCN;Data Source=192.168.0.106,1433;User ID=sa;Initial Catalog=web"
+        Dim connectionString As String = My.Settings.Server & ";Initial Catalog=web"
         ' Platform names come from the distinct db values of utenti, uppercased. EstraiDati uses
         ' the selected name as a table prefix for 2008-2009 and as the database name from 2011.
         Dim sql As String = "SELECT DISTINCT db FROM utenti ORDER BY db"
