@@ -72,8 +72,6 @@ Public Class frmStatistiche
 
             PrnModulo.StampaTesto.PrinterSettings = StampaDialog.PrinterSettings
 
-            AddHandler PrnModulo.StampaTesto.PrintPage, AddressOf PrnModulo.StampaDoc
-
             PrnModulo.StampaTesto.DocumentName = "Statistiche Fatturazione"
 
             PrnModulo.StampaTesto.Print()

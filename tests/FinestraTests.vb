@@ -1,3 +1,4 @@
+Imports System.Drawing.Printing
 Imports System.IO
 Imports System.Threading
 Imports System.Threading.Tasks
@@ -91,6 +92,17 @@ Public Class FinestraTests
         Finestra.Invoke(New Action(Sub() Finestra.cmbPiatta.SelectedIndex = -1))
         Premi(Finestra.btnEstrai, DialogResult.OK)
         Assert.Equal("", CStr(Finestra.Invoke(New Func(Of String)(Function() Finestra.txtStat.Text))))
+    End Sub
+
+    <Fact>
+    Public Sub StampaOgniParteUnaVolta()
+        Dim anteprima As New PreviewPrintController
+        PrnModulo.StampaTesto.PrintController = anteprima
+        Finestra.Invoke(New Action(Sub() Finestra.txtStat.Text = String.Join(vbCrLf, Enumerable.Range(1, 120))))
+        Premi(Finestra.btnStampa, DialogResult.Cancel)
+        Assert.Empty(anteprima.GetPreviewPageInfo())
+        Premi(Finestra.btnStampa, DialogResult.OK)
+        Assert.Equal(3, anteprima.GetPreviewPageInfo().Length)
     End Sub
 
     ' Presses the button on the window's thread and answers the modal dialog that it opens.
