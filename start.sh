@@ -7,8 +7,10 @@ cd "$(dirname "$0")"
 bash .ci/setup
 dotnet build src
 dotnet build stubs
-mono stubs/bin/Debug/net48/SqlServerStandIn.exe "${1:-stubs/seed.sql}" > /tmp/sqlserver-standin.log &
+log=/tmp/sqlserver-standin.log
+: > $log
+mono stubs/bin/Debug/net48/SqlServerStandIn.exe "${1:-stubs/seed.sql}" > $log &
 trap 'kill $!' EXIT
-until grep -q listening /tmp/sqlserver-standin.log; do sleep 0.2; done
+until grep -q listening $log; do sleep 0.2; done
 run=; [ -n "$DISPLAY" ] || run="xvfb-run -a"
 $run mono src/bin/Debug/net48/Statisticheperfatturazione.exe
