@@ -24,6 +24,8 @@ Module PrnModulo
         e.Graphics.MeasureString(StringToPrint, fnt, sizeF, sf, chars, lines)
         Dim toPrint As String = StringToPrint.Substring(0, chars)
         e.Graphics.DrawString(toPrint, fnt, System.Drawing.Brushes.Black, rectF, sf)
+        fnt.Dispose()
+        sf.Dispose()
 
         ' The unprinted rest stays in StringToPrint, and PrintPage is raised again while
         ' HasMorePages is True.

@@ -20,6 +20,7 @@ Public Class frmStatistiche
             End While
         Catch ex As SqlException
             Console.WriteLine(ex.ToString())
+            MsgBox(ex.Message)
 
         Finally
             connection.Close()
