@@ -112,7 +112,7 @@ Module Procedure
 
         End If
 
-        Return CStr(mesi)
+        Return mesi
 
     End Function
 
